@@ -1,6 +1,3 @@
-Imports System.Text
-Imports System.Web
-Imports System.Web.Hosting
 Imports DevExpress.XtraReports.UI
 Imports Fennoren.InternalSales.Transaction
 Imports Fennoren.Shopaid.Interfaces

@@ -1,4 +1,3 @@
-Imports System.Configuration
 Imports Npgsql
 
 Namespace Global.Fennoren.Web.Help

@@ -1,5 +1,4 @@
 Imports PrintExample
-Imports System.Web.Hosting
 Imports Fennoren.Web.Help
 
 ''' <summary>

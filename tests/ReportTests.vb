@@ -1,4 +1,3 @@
-Imports System.Text
 Imports Fennoren.InternalSales.Transaction
 
 Public Class ReportTests

@@ -28,6 +28,7 @@ Namespace XtraReports.UI
 
     Public Class XRControl
         Inherits Component
+        Implements ISupportInitialize
 
         Public Property Name As String
         Public Property Text As String = ""
@@ -67,10 +68,20 @@ Namespace XtraReports.UI
             RaiseEvent AfterPrint(Me, EventArgs.Empty)
         End Sub
 
-        Friend Overridable Sub Print(ByVal writer As TextWriter, ByVal row As DataRow)
+        Friend Sub Print(ByVal writer As TextWriter, ByVal row As DataRow)
             BeginPrint(row)
-            If Text <> "" Then writer.WriteLine(Text)
+            WriteContent(writer, row)
             EndPrint(writer, row)
+        End Sub
+
+        Friend Overridable Sub WriteContent(ByVal writer As TextWriter, ByVal row As DataRow)
+            If Text <> "" Then writer.WriteLine(Text)
+        End Sub
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
     End Class
 
@@ -87,8 +98,7 @@ Namespace XtraReports.UI
         Inherits XRControl
         Public ReadOnly Property Cells As New List(Of XRTableCell)
 
-        Friend Overrides Sub Print(ByVal writer As TextWriter, ByVal row As DataRow)
-            BeginPrint(row)
+        Friend Overrides Sub WriteContent(ByVal writer As TextWriter, ByVal row As DataRow)
             For Each cell In Cells
                 cell.BeginPrint(row)
             Next
@@ -96,42 +106,30 @@ Namespace XtraReports.UI
             For Each cell In Cells
                 cell.EndPrint(writer, row)
             Next
-            EndPrint(writer, row)
         End Sub
     End Class
 
     Public Class XRTable
         Inherits XRControl
-        Implements ISupportInitialize
         Public ReadOnly Property Rows As New List(Of XRTableRow)
 
-        Friend Overrides Sub Print(ByVal writer As TextWriter, ByVal row As DataRow)
-            BeginPrint(row)
+        Friend Overrides Sub WriteContent(ByVal writer As TextWriter, ByVal row As DataRow)
             For Each tableRow In Rows
                 tableRow.Print(writer, row)
             Next
-            EndPrint(writer, row)
-        End Sub
-
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
     End Class
 
     ''' <summary>Holds an RTF document and prints its plain text, one line a paragraph.</summary>
     Public Class XRRichText
         Inherits XRControl
-        Implements ISupportInitialize
         Public Property SerializableRtfString As String
 
         Public Sub LoadFile(ByVal path As String)
             SerializableRtfString = File.ReadAllText(path)
         End Sub
 
-        Friend Overrides Sub Print(ByVal writer As TextWriter, ByVal row As DataRow)
-            BeginPrint(row)
+        Friend Overrides Sub WriteContent(ByVal writer As TextWriter, ByVal row As DataRow)
             Dim html As New XDocument()
             Using htmlWriter = html.CreateWriter()
                 RtfPipe.Rtf.ToHtml(SerializableRtfString, htmlWriter, Nothing)
@@ -139,13 +137,6 @@ Namespace XtraReports.UI
             For Each paragraph In html.Descendants("p")
                 writer.WriteLine(paragraph.Value)
             Next
-            EndPrint(writer, row)
-        End Sub
-
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
     End Class
 
@@ -183,8 +174,7 @@ Namespace XtraReports.UI
     End Class
 
     Public Class XtraReport
-        Inherits Component
-        Implements ISupportInitialize
+        Inherits XRControl
 
         Public ReadOnly Property Bands As New List(Of Band)
         Public Property Margins As Margins
@@ -214,12 +204,6 @@ Namespace XtraReports.UI
                     Next
                 Next
             End Using
-        End Sub
-
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
     End Class
 End Namespace
