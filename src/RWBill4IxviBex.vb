@@ -19,11 +19,12 @@ Public Class RWBill4IxviBex
 
     ''' <summary>
     ''' Group footer prints after all detail rows, so TQty holds their sum; quantities 2 and 3.5
-    ''' show "5.50".
+    ''' show "5.50". TQty then starts again for the next group or rendering.
     ''' </summary>
     Private Sub cellTotalQty_BeforePrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles cellTotalQty.BeforePrint
         Try
             cellTotalQty.Text = Format(TQty, "FIXED")
+            TQty = 0
         Catch ex As Exception
 
         End Try

@@ -14,9 +14,11 @@ Public Class ReportTests
         report.DataMember = "Products"
         report.cellQty.DataBindings.Add("Text", ds, "Products.QuantityPB")
 
-        Using text As New MemoryStream()
-            report.ExportToText(text)
-            Assert.Contains("Total Qty :     | 5.50 |", Encoding.UTF8.GetString(text.ToArray()))
-        End Using
+        For Each rendering In {"preview", "print"}
+            Using text As New MemoryStream()
+                report.ExportToText(text)
+                Assert.Contains("Total Qty :     | 5.50 |", Encoding.UTF8.GetString(text.ToArray()))
+            End Using
+        Next
     End Sub
 End Class
