@@ -349,7 +349,7 @@ Public Class IxviBex
                 For Each dr In dsTax.Tables(0).Rows
                     strTaxBreak = strTaxBreak & dr("Description") & " = " & dr("TaxAmount") & "  "
                 Next
-                rptBill.lblTaxBreakUp.Text = strTaxBreak.ToString()
+                rptBill.lblTaxBreakUp.Text = strTaxBreak
             End If
 
             rptBill.celltotItems.Text = rowCount.ToString()
